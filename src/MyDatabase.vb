@@ -241,7 +241,7 @@ Public Class MyDatabase
                ByVal projectId As String, ByVal employeeId As String, ByVal activityId As String,
                ByVal description As String, ByVal pMemo As String)
 
-   Return True
+   Return saveTimeEntry(Today.ToShortDateString, hours + minutes / 60 + seconds / 3600, activityId, employeeId, projectId, description, pMemo)
 
  End Function
  Public Function saveTimeEntry(ByVal pDate As String, ByVal pHours As String, ByVal pActivity As String,
