@@ -10,12 +10,12 @@ fi
 [ -n "$(pg_lsclusters -h)" ] || pg_createcluster "$(ls /usr/lib/postgresql | sort -n | tail -1)" main >/dev/null
 service postgresql start >/dev/null
 for i in $(seq 30); do pg_isready -q -h localhost && break; sleep 1; done
-as_postgres() { su postgres -c "psql -q -v ON_ERROR_STOP=1 $*"; }
-if [ -z "$(as_postgres -tAc "\"SELECT 1 FROM pg_roles WHERE rolname = 'bq'\"")" ]; then
-    as_postgres -c "\"CREATE ROLE bq LOGIN PASSWORD 'bq'\""
+as_postgres() { runuser -u postgres -- psql -q -v ON_ERROR_STOP=1 "$@"; }
+if [ -z "$(as_postgres -tAc "SELECT 1 FROM pg_roles WHERE rolname = 'bq'")" ]; then
+    as_postgres -c "CREATE ROLE bq LOGIN PASSWORD 'bq'"
 fi
-if [ -z "$(as_postgres -tAc "\"SELECT 1 FROM pg_database WHERE datname = 'bq100'\"")" ]; then
-    as_postgres -c "\"CREATE DATABASE bq100 OWNER bq\""
+if [ -z "$(as_postgres -tAc "SELECT 1 FROM pg_database WHERE datname = 'bq100'")" ]; then
+    as_postgres -c "CREATE DATABASE bq100 OWNER bq"
     # The given queries join strings with +, as SQL Server and Access do.
     PGPASSWORD=bq psql -q -v ON_ERROR_STOP=1 -h localhost -U bq bq100 \
         -c "CREATE OPERATOR + (LEFTARG = text, RIGHTARG = text, FUNCTION = textcat)" -f "$root/src/schema.sql"
