@@ -39,6 +39,7 @@ Public Class MyDatabase
        gp_cnGlobal(True)
        Select Case UCase$(gs_DataProvider)
          Case "MYSQL"
+           intRecCount = gf_ExecuteQueryScalar("SELECT count(EmployeeID) FROM Employee WHERE EmployeeID = ? AND BQUser <> 0;", cnGlobal, pUserID.Trim)
          Case Else
            Dim sqlstr As String
            sqlstr = "SELECT count(EmployeeID) FROM Employee WHERE employeeID='" & pUserID.Trim.Replace("'", "''")
@@ -139,6 +140,7 @@ Public Class MyDatabase
    Const gTE_Project_Descr_Width As Integer = 50
 
    Dim SQLstr As String = "SELECT ProjectID + ' ; ' + ProjectName As ID FROM Project ORDER BY ProjectID;"
+   Dim SQLvalues() As Object = {}
 
    If gs_UserID.ToUpper <> "SUPERVISOR" And gb_SecurityOn Then
      'Don't do further constricted (non-super-user) security on projects.
@@ -149,14 +151,15 @@ Public Class MyDatabase
      If gi_TimeEntrySec(22) = 0 Then
        SQLstr = "SELECT ProjectID + ' ; ' + ProjectName As ID FROM Project "
        SQLstr += "INNER JOIN EmployeeControl ON EmployeeControl.ControlID = Project.ProjectID "
-       SQLstr += "WHERE ControlType = 1 "
+       SQLstr += "WHERE ControlType = 1 AND EmployeeControl.EmployeeID = ? "
        SQLstr += "ORDER BY ProjectID;"
+       SQLvalues = {gs_UserID}
      End If
    End If
 
    Dim dt As New DataTable
 
-   dt = gf_GetDataTable(SQLstr, cnGlobal)
+   dt = gf_GetDataTable(SQLstr, cnGlobal, SQLvalues)
    If Not dt Is Nothing Then
      Dim projects(dt.Rows.Count) As DataRow
      dt.Rows.CopyTo(projects, 0)
@@ -206,6 +209,7 @@ Public Class MyDatabase
    Dim readerSQL As SqlDataReader
 
    Dim SQLstr As String = "SELECT ActivityID + ' ; ' + ActivityDescription as ID FROM Activity ORDER BY ActivityID;"
+   Dim SQLvalues() As Object = {}
 
    'Modify string if only user can use assigned activities and he's not super
    If gs_UserID.ToUpper <> "SUPERVISOR" And gb_SecurityOn Then
@@ -217,8 +221,9 @@ Public Class MyDatabase
      If gi_TimeEntrySec(22) = 0 Then
        SQLstr = "SELECT ActivityID + ' ; ' + ActivityDescription as ID FROM Activity "
        SQLstr += "INNER JOIN EmployeeControl ON EmployeeControl.ControlID = Activity.ActivityID "
-       SQLstr += "WHERE ControlType = 2 "
+       SQLstr += "WHERE ControlType = 2 AND EmployeeControl.EmployeeID = ? "
        SQLstr += "ORDER BY ActivityID;"
+       SQLvalues = {gs_UserID}
 
      End If
 
@@ -226,7 +231,7 @@ Public Class MyDatabase
 
    Dim dt As New DataTable
 
-   dt = gf_GetDataTable(SQLstr, cnGlobal)
+   dt = gf_GetDataTable(SQLstr, cnGlobal, SQLvalues)
    If Not dt Is Nothing Then
      Dim activities(dt.Rows.Count) As DataRow
      dt.Rows.CopyTo(activities, 0)
@@ -263,7 +268,7 @@ Public Class MyDatabase
    '---------------------------------
    '-- Pre Validation of Time Entry
 
-   If pHours = 0 And IsOverTime = False Then
+   If (pHours = "" OrElse pHours = 0) And IsOverTime = False Then
      Return "Zero hour Time Entry is not allowed."
    ElseIf pHours < 0 Or pHours < 0 Then
      Return "Negative Time Entry is not allowed."
@@ -351,9 +356,9 @@ Public Class MyDatabase
    MyEmployee.Tax2 = 0
    MyEmployee.Tax3 = 0
 
-   MyEmployee.StartTime = (Now.ToShortDateString & pStartTime)
+   MyEmployee.StartTime = (TEDate & pStartTime)
 
-   MyEmployee.StopTime = (Now.ToShortDateString & pStopTime)
+   MyEmployee.StopTime = (TEDate & pStopTime)
 
    If pMemo <> "" Then
      'Set the memo in the TE object directly in the class TimeEntry
@@ -377,6 +382,7 @@ Public Class MyDatabase
    myMessage = MyEmployee.ReturnMessage
 
 
-   Return OkInsert
+   If OkInsert Then Return OkInsert
+   Return myMessage
  End Function
 End Class

@@ -18,7 +18,7 @@ Module modGlobal
         Dim builder As New Common.DbConnectionStringBuilder With {.ConnectionString = gs_ConnectString}
         Dim provider As Object = Nothing
         builder.TryGetValue("Provider", provider)
-        gs_DataProvider = If(UCase(provider & "") Like "MICROSOFT.JET*", "JET", "SQL")
+        gs_DataProvider = If(UCase(provider & "") Like "MICROSOFT.JET*", "JET", If(UCase(provider & "") Like "MYSQL*", "MYSQL", "SQL"))
         Return gs_ConnectString
     End Function
 
@@ -36,11 +36,15 @@ Module modGlobal
         Return cmd.ExecuteScalar()
     End Function
 
-    ' All rows of the query, or Nothing when it fails.
-    Public Function gf_GetDataTable(ByVal pSQL As String, ByVal pConnection As OleDbConnection) As DataTable
+    ' All rows of the query, its ? bound to pValues in order, or Nothing when it fails.
+    Public Function gf_GetDataTable(ByVal pSQL As String, ByVal pConnection As OleDbConnection, ByVal ParamArray pValues() As Object) As DataTable
         Try
             Dim table As New DataTable
-            Dim adapter As New OleDbDataAdapter(pSQL, pConnection)
+            Dim cmd As New OleDbCommand(pSQL, pConnection)
+            For Each value As Object In pValues
+                cmd.Parameters.AddWithValue("?", value)
+            Next
+            Dim adapter As New OleDbDataAdapter(cmd)
             adapter.Fill(table)
             Return table
         Catch ex As Exception

@@ -30,7 +30,7 @@ Namespace System.Data.OleDb
     End Class
 
     Public Class OleDbCommand
-        Private ReadOnly Inner As NpgsqlCommand
+        Friend ReadOnly Inner As NpgsqlCommand
         Public ReadOnly Parameters As OleDbParameterCollection
 
         ' Each ? outside a quoted literal becomes Npgsql's positional $1, $2, ... in the order written.
@@ -101,8 +101,8 @@ Namespace System.Data.OleDb
     Public Class OleDbDataAdapter
         Private ReadOnly Inner As NpgsqlDataAdapter
 
-        Public Sub New(ByVal selectCommandText As String, ByVal connection As OleDbConnection)
-            Inner = New NpgsqlDataAdapter(selectCommandText, connection.Inner)
+        Public Sub New(ByVal selectCommand As OleDbCommand)
+            Inner = New NpgsqlDataAdapter(selectCommand.Inner)
         End Sub
 
         Public Function Fill(ByVal table As DataTable) As Integer

@@ -10,7 +10,7 @@ Public Class MyDatabaseTests
             "INSERT INTO Project VALUES ('P1', 'Alpha'), ('P2', 'Beta'); " &
             "INSERT INTO Activity VALUES ('A1', 'Design', 1), ('A2', 'Build', 0); " &
             "INSERT INTO Employee VALUES ('E1', 'Ann', 'Lee', -1, 80, 40), ('E2', 'Bob', 'Roe', 0, 70, 35); " &
-            "INSERT INTO EmployeeControl VALUES ('E1', 'P2', 1), ('E1', 'A2', 2)")
+            "INSERT INTO EmployeeControl VALUES ('E1', 'P2', 1), ('E1', 'A2', 2), ('E2', 'P1', 1), ('E2', 'P2', 1), ('E2', 'A1', 2)")
     End Sub
 
     Private Function Run(ByVal sql As String) As String
@@ -38,6 +38,10 @@ Public Class MyDatabaseTests
         Assert.Equal("Incorrect Logon Parameters", database.Login("E1", "bad"))
         Assert.Equal("Incorrect Logon Parameters", database.Login("SUPERVISOR", ""))
         Assert.Equal("", database.Login("E1", "e1"))
+        Dim settings As String = Environment.GetEnvironmentVariable("BQ100")
+        Environment.SetEnvironmentVariable("BQ100", settings & ";Provider=MySQLProv")
+        Assert.Equal("", database.Login("E1", "e1"))
+        Environment.SetEnvironmentVariable("BQ100", settings)
     End Sub
 
     <Fact>
@@ -86,6 +90,7 @@ Public Class MyDatabaseTests
     Public Sub SaveTimeEntryRefusesBadEntries()
         database.Login("SUPERVISOR", "")
         Assert.Equal("Zero hour Time Entry is not allowed.", database.saveTimeEntry("12/15/2026", "0", "A1", "E1", "P1", "", ""))
+        Assert.Equal("Zero hour Time Entry is not allowed.", database.saveTimeEntry("12/15/2026", "", "A1", "E1", "P1", "", ""))
         Assert.Equal("Incorrect Activity Code", database.saveTimeEntry("12/15/2026", "1", "A9", "E1", "P1", "", ""))
         Assert.Equal("Incorrect Employee Code", database.saveTimeEntry("12/15/2026", "1", "A1", "E9", "P1", "", ""))
         Assert.Equal("Incorrect Project Code", database.saveTimeEntry("12/15/2026", "1", "A1", "E1", "P9", "", ""))
