@@ -28,23 +28,24 @@ Module modGlobal
         gb_SecurityOn = gf_ExecuteQueryScalar("SELECT Password FROM SecurityUser WHERE UserID = ?", cnGlobal, "SUPERVISOR") & "" <> ""
     End Sub
 
-    Public Function gf_ExecuteQueryScalar(ByVal pSQL As String, ByVal pConnection As OleDbConnection, ByVal ParamArray pValues() As Object) As Object
+    ' pSQL as a command on pConnection, its ? bound to pValues in order.
+    Private Function gf_NewCommand(ByVal pSQL As String, ByVal pConnection As OleDbConnection, ByVal pValues() As Object) As OleDbCommand
         Dim cmd As New OleDbCommand(pSQL, pConnection)
         For Each value As Object In pValues
             cmd.Parameters.AddWithValue("?", value)
         Next
-        Return cmd.ExecuteScalar()
+        Return cmd
+    End Function
+
+    Public Function gf_ExecuteQueryScalar(ByVal pSQL As String, ByVal pConnection As OleDbConnection, ByVal ParamArray pValues() As Object) As Object
+        Return gf_NewCommand(pSQL, pConnection, pValues).ExecuteScalar()
     End Function
 
     ' All rows of the query, its ? bound to pValues in order, or Nothing when it fails.
     Public Function gf_GetDataTable(ByVal pSQL As String, ByVal pConnection As OleDbConnection, ByVal ParamArray pValues() As Object) As DataTable
         Try
             Dim table As New DataTable
-            Dim cmd As New OleDbCommand(pSQL, pConnection)
-            For Each value As Object In pValues
-                cmd.Parameters.AddWithValue("?", value)
-            Next
-            Dim adapter As New OleDbDataAdapter(cmd)
+            Dim adapter As New OleDbDataAdapter(gf_NewCommand(pSQL, pConnection, pValues))
             adapter.Fill(table)
             Return table
         Catch ex As Exception
@@ -60,10 +61,8 @@ Module modGlobal
     End Function
 
     Public Function gf_getSecuritySettings(ByVal pModule As Integer, ByVal pUserID As String, ByRef pModuleSettings As String, ByRef pModuleSettingsAsc As String) As Boolean
-        Dim cmd As New OleDbCommand("SELECT ModuleSettings, ModuleSettingsAsc FROM SecuritySettings WHERE UserID = ? AND ModuleID = ?", cnGlobal)
-        cmd.Parameters.AddWithValue("?", pUserID)
-        cmd.Parameters.AddWithValue("?", pModule)
-        Dim reader As OleDbDataReader = cmd.ExecuteReader()
+        Dim reader As OleDbDataReader = gf_NewCommand("SELECT ModuleSettings, ModuleSettingsAsc FROM SecuritySettings WHERE UserID = ? AND ModuleID = ?",
+                                                      cnGlobal, {pUserID, pModule}).ExecuteReader()
         gf_getSecuritySettings = reader.Read()
         If gf_getSecuritySettings Then
             pModuleSettings = reader("ModuleSettings") & ""
