@@ -270,7 +270,7 @@ Public Class MyDatabase
 
    If (pHours = "" OrElse pHours = 0) And IsOverTime = False Then
      Return "Zero hour Time Entry is not allowed."
-   ElseIf pHours < 0 Or pHours < 0 Then
+   ElseIf pHours < 0 Then
      Return "Negative Time Entry is not allowed."
    End If
 
