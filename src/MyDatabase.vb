@@ -45,10 +45,7 @@ Public Class MyDatabase
            sqlstr = "SELECT count(EmployeeID) FROM Employee WHERE employeeID='" & pUserID.Trim.Replace("'", "''")
            sqlstr += "' And BQUser <> 0;"
            Dim cmd As New OleDbCommand(sqlstr, cnGlobal)
-           Dim ret As Object
-           ret = cmd.ExecuteScalar()
-
-           intRecCount = CType(ret, Integer)
+           intRecCount = cmd.ExecuteScalar()
        End Select
 
        If intRecCount = 0 Then
