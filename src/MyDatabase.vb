@@ -18,7 +18,7 @@ Public Class MyDatabase
  Public Function Login(ByVal pUserID As String, ByVal pPassword As String) As String
 
    'After all Vista Gadget issue commands to JS the output of this method is sent back to JS. JS invokes this method after on load is called.
-   Dim protectBQConnection As DataBaseType = DataBaseType.MSAccess
+   Dim myDataBaseType As DataBaseType = DataBaseType.MSAccess
    Dim myBQConnectionString As String = getBQConnectString("BQ100", "")
 
    Dim myReturnMessage As String
