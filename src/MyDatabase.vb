@@ -272,12 +272,12 @@ Public Class MyDatabase
    End If
 
    Description = pActivity
-   Dim MyEmployee As BQVistaGadget100.BQTimeEntry.TimeEntry
+   Dim MyTimeEntry As BQVistaGadget100.BQTimeEntry.TimeEntry
    If gs_DataProvider.ToUpper = "JET" Then
-     MyEmployee = New BQVistaGadget100.BQTimeEntry.TimeEntry(cnGlobal, BQVistaGadget100.BQTimeEntry.DataBaseType.MSAccess)
+     MyTimeEntry = New BQVistaGadget100.BQTimeEntry.TimeEntry(cnGlobal, BQVistaGadget100.BQTimeEntry.DataBaseType.MSAccess)
 
    Else
-     MyEmployee = New BQVistaGadget100.BQTimeEntry.TimeEntry(cnGlobal, BQVistaGadget100.BQTimeEntry.DataBaseType.SQL)
+     MyTimeEntry = New BQVistaGadget100.BQTimeEntry.TimeEntry(cnGlobal, BQVistaGadget100.BQTimeEntry.DataBaseType.SQL)
 
    End If
 
@@ -292,15 +292,15 @@ Public Class MyDatabase
    strProjectIDRecord(0) = strProjectIDRecord(0).Replace("""", "")
 
 
-   MyEmployee.ActivityTable = gf_GetDataTable("Select * FROM Activity WHERE ActivityID='" & strActivityCodeRecord(0).Replace("'", "''") & "'", cnGlobal)
+   MyTimeEntry.ActivityTable = gf_GetDataTable("Select * FROM Activity WHERE ActivityID='" & strActivityCodeRecord(0).Replace("'", "''") & "'", cnGlobal)
 
-   MyEmployee.EmployeeTable = gf_GetDataTable("Select * FROM Employee WHERE EmployeeID='" & strEmployeeIDRecord(0).Replace("'", "''") & "'", cnGlobal)
-   MyEmployee.ProjectTable = gf_GetDataTable("Select * FROM Project WHERE ProjectID='" & strProjectIDRecord(0).Replace("'", "''") & "'", cnGlobal)
+   MyTimeEntry.EmployeeTable = gf_GetDataTable("Select * FROM Employee WHERE EmployeeID='" & strEmployeeIDRecord(0).Replace("'", "''") & "'", cnGlobal)
+   MyTimeEntry.ProjectTable = gf_GetDataTable("Select * FROM Project WHERE ProjectID='" & strProjectIDRecord(0).Replace("'", "''") & "'", cnGlobal)
 
-   MyEmployee.IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = True
+   MyTimeEntry.IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = True
 
-   If MyEmployee.ActivityTable IsNot Nothing Then
-     If MyEmployee.ActivityTable.Rows.Count <= 0 Then
+   If MyTimeEntry.ActivityTable IsNot Nothing Then
+     If MyTimeEntry.ActivityTable.Rows.Count <= 0 Then
        Return "Incorrect Activity Code"
      End If
 
@@ -308,8 +308,8 @@ Public Class MyDatabase
      Return "Incorrect Activity Code"
    End If
 
-   If MyEmployee.EmployeeTable IsNot Nothing Then
-     If MyEmployee.EmployeeTable.Rows.Count <= 0 Then
+   If MyTimeEntry.EmployeeTable IsNot Nothing Then
+     If MyTimeEntry.EmployeeTable.Rows.Count <= 0 Then
        Return "Incorrect Employee Code"
      End If
 
@@ -318,8 +318,8 @@ Public Class MyDatabase
    End If
 
 
-   If MyEmployee.ProjectTable IsNot Nothing Then
-     If MyEmployee.ProjectTable.Rows.Count <= 0 Then
+   If MyTimeEntry.ProjectTable IsNot Nothing Then
+     If MyTimeEntry.ProjectTable.Rows.Count <= 0 Then
        Return "Incorrect Project Code"
      End If
 
@@ -335,48 +335,48 @@ Public Class MyDatabase
 
    End If
 
-   MyEmployee.Description = pTEDescription
-   MyEmployee.GeneralTimeEntry = New BQVistaGadget100.BQTimeEntry.GeneralTimeEntry(cnGlobal)
-   MyEmployee.GetCorrectRates = New BQVistaGadget100.BQTimeEntry.RatesForTimeEntry(cnGlobal)
+   MyTimeEntry.Description = pTEDescription
+   MyTimeEntry.GeneralTimeEntry = New BQVistaGadget100.BQTimeEntry.GeneralTimeEntry(cnGlobal)
+   MyTimeEntry.GetCorrectRates = New BQVistaGadget100.BQTimeEntry.RatesForTimeEntry(cnGlobal)
 
-   MyEmployee.IsOverTime = False
+   MyTimeEntry.IsOverTime = False
 
-   MyEmployee.ExtraWork = 0
+   MyTimeEntry.ExtraWork = 0
 
 
    '*********************************************************************************************
    'Billable is taken from the activity
-   MyEmployee.Billable = CInt(MyEmployee.ActivityTable.Rows(0).Item("ActivityBillable"))
+   MyTimeEntry.Billable = CInt(MyTimeEntry.ActivityTable.Rows(0).Item("ActivityBillable"))
 
    '*********************************************************************************************
-   MyEmployee.Tax1 = 0
-   MyEmployee.Tax2 = 0
-   MyEmployee.Tax3 = 0
+   MyTimeEntry.Tax1 = 0
+   MyTimeEntry.Tax2 = 0
+   MyTimeEntry.Tax3 = 0
 
-   MyEmployee.StartTime = (TEDate & pStartTime)
+   MyTimeEntry.StartTime = (TEDate & pStartTime)
 
-   MyEmployee.StopTime = (TEDate & pStopTime)
+   MyTimeEntry.StopTime = (TEDate & pStopTime)
 
    If pMemo <> "" Then
      'Set the memo in the TE object directly in the class TimeEntry
-     MyEmployee.Memo = pMemo
+     MyTimeEntry.Memo = pMemo
 
    End If
 
-   MyEmployee.ShowMemoOnInvoice = True
-   MyEmployee.ShowMemoOnJournal = False
+   MyTimeEntry.ShowMemoOnInvoice = True
+   MyTimeEntry.ShowMemoOnJournal = False
 
    If pHours <> "" Then
-     MyEmployee.aHours = CDbl(pHours)
-     MyEmployee.TEHours = CDbl(pHours)
+     MyTimeEntry.aHours = CDbl(pHours)
+     MyTimeEntry.TEHours = CDbl(pHours)
 
    End If
-   MyEmployee.IsApproved = 0
-   MyEmployee.TEDate = CDate("#" & pDate & "#")
-   MyEmployee.ApprovalStatus = 0
+   MyTimeEntry.IsApproved = 0
+   MyTimeEntry.TEDate = CDate("#" & pDate & "#")
+   MyTimeEntry.ApprovalStatus = 0
 
-   Dim OkInsert As Boolean = MyEmployee.InsertTimeEntry
-   myMessage = MyEmployee.ReturnMessage
+   Dim OkInsert As Boolean = MyTimeEntry.InsertTimeEntry
+   myMessage = MyTimeEntry.ReturnMessage
 
 
    If OkInsert Then Return OkInsert
