@@ -29,7 +29,7 @@ Module modGlobal
     End Sub
 
     ' pSQL as a command on pConnection, its ? bound to pValues in order.
-    Private Function gf_NewCommand(ByVal pSQL As String, ByVal pConnection As OleDbConnection, ByVal pValues() As Object) As OleDbCommand
+    Public Function gf_NewCommand(ByVal pSQL As String, ByVal pConnection As OleDbConnection, ByVal pValues() As Object) As OleDbCommand
         Dim cmd As New OleDbCommand(pSQL, pConnection)
         For Each value As Object In pValues
             cmd.Parameters.AddWithValue("?", value)

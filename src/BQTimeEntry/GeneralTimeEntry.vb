@@ -11,18 +11,15 @@ Namespace BQTimeEntry
         End Sub
 
         Public Sub InsertTimeEntry(ByVal pEntry As TimeEntry)
-            Dim cmd As New OleDbCommand("INSERT INTO TimeEntry (TEDate, EmployeeID, ProjectID, ActivityID, Description, Memo, TEHours, aHours, " &
-                "HourlyRate, HourlyCost, Billable, IsOverTime, ExtraWork, Tax1, Tax2, Tax3, StartTime, StopTime, ShowMemoOnInvoice, " &
-                "ShowMemoOnJournal, IsApproved, ApprovalStatus) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)", myConnection)
             With pEntry
-                For Each value As Object In New Object() {.TEDate, .EmployeeTable.Rows(0)("EmployeeID"), .ProjectTable.Rows(0)("ProjectID"),
+                gf_NewCommand("INSERT INTO TimeEntry (TEDate, EmployeeID, ProjectID, ActivityID, Description, Memo, TEHours, aHours, " &
+                    "HourlyRate, HourlyCost, Billable, IsOverTime, ExtraWork, Tax1, Tax2, Tax3, StartTime, StopTime, ShowMemoOnInvoice, " &
+                    "ShowMemoOnJournal, IsApproved, ApprovalStatus) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)", myConnection,
+                    New Object() {.TEDate, .EmployeeTable.Rows(0)("EmployeeID"), .ProjectTable.Rows(0)("ProjectID"),
                         .ActivityTable.Rows(0)("ActivityID"), .Description, .Memo, .TEHours, .aHours, .HourlyRate, .HourlyCost, .Billable,
                         .IsOverTime, .ExtraWork, .Tax1, .Tax2, .Tax3, .StartTime, .StopTime, .ShowMemoOnInvoice, .ShowMemoOnJournal,
-                        .IsApproved, .ApprovalStatus}
-                    cmd.Parameters.AddWithValue("?", value)
-                Next
+                        .IsApproved, .ApprovalStatus}).ExecuteNonQuery()
             End With
-            cmd.ExecuteNonQuery()
         End Sub
     End Class
 

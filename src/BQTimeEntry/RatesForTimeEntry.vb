@@ -11,9 +11,7 @@ Namespace BQTimeEntry
         End Sub
 
         Public Sub GetHourlyRates(ByVal pEmployeeID As String, ByRef pHourlyRate As Double, ByRef pHourlyCost As Double)
-            Dim cmd As New OleDbCommand("SELECT BillRate, CostRate FROM Employee WHERE EmployeeID = ?", myConnection)
-            cmd.Parameters.AddWithValue("?", pEmployeeID)
-            Dim reader As OleDbDataReader = cmd.ExecuteReader()
+            Dim reader As OleDbDataReader = gf_NewCommand("SELECT BillRate, CostRate FROM Employee WHERE EmployeeID = ?", myConnection, {pEmployeeID}).ExecuteReader()
             If reader.Read() Then
                 pHourlyRate = reader("BillRate")
                 pHourlyCost = reader("CostRate")
